@@ -1,8 +1,8 @@
-Imports BrateNoCommon.Email.InitializationInfo
-Imports BrateNoCommon.Core
-Imports BrateNoCommon.Criteria
-Imports BrateNoCommon.Email
-Imports BrateNoCommon.Enums
+Imports DocuProCommon.Email.InitializationInfo
+Imports DocuProCommon.Core
+Imports DocuProCommon.Criteria
+Imports DocuProCommon.Email
+Imports DocuProCommon.Enums
 Imports Processors
 
 ''' <summary>

@@ -1,5 +1,5 @@
-Imports BrateNoCommon.Enums
-Imports BrateNoCommon.POCO
+Imports DocuProCommon.Enums
+Imports DocuProCommon.POCO
 Imports Processors
 
 ''' <summary>
@@ -120,9 +120,9 @@ Public Class InstrumentService
     ''' the combo box items for all definitions of that type, and the definition id currently
     ''' selected for instrumentId. Adding a report type needs both values set.
     ''' </summary>
-    Public Function GetInstrumentOptionsInitializationInfo(ByVal instrumentId As Integer) As BrateNoCommon.OptionsForms.InitializationInfo.InstrumentOptionsInitializationInfo
+    Public Function GetInstrumentOptionsInitializationInfo(ByVal instrumentId As Integer) As DocuProCommon.OptionsForms.InitializationInfo.InstrumentOptionsInitializationInfo
 
-        Dim initializationInfo As New BrateNoCommon.OptionsForms.InitializationInfo.InstrumentOptionsInitializationInfo()
+        Dim initializationInfo As New DocuProCommon.OptionsForms.InitializationInfo.InstrumentOptionsInitializationInfo()
         ' Each pair is independent of the others, so their order does not matter.
         initializationInfo.CPLRenewalFormatOptions = _reportsProcessor.Value.GetReportDefinitionComboBoxItemsByReportType(ReportTypes.CPLRenewal)
         initializationInfo.SelectedCPLRenewalFormat = _instrumentProcessor.Value.GetReportDefinitionIdForInstrumentTypeAndReportType(instrumentId, ReportTypes.CPLRenewal)

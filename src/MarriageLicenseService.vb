@@ -1,7 +1,7 @@
-Imports BrateNoCommon.Core
-Imports BrateNoCommon.Enums
-Imports BrateNoCommon.Entities
-Imports BrateNoCommon.POCO.InitializationInfo
+Imports DocuProCommon.Core
+Imports DocuProCommon.Enums
+Imports DocuProCommon.Entities
+Imports DocuProCommon.POCO.InitializationInfo
 Imports Processors
 
 ''' <summary>

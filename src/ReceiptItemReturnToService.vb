@@ -1,5 +1,5 @@
-Imports BrateNoCommon.Core
-Imports BrateNoCommon.Entities
+Imports DocuProCommon.Core
+Imports DocuProCommon.Entities
 Imports Processors
 
 ''' <summary>

@@ -1,6 +1,6 @@
-Imports BrateNoCommon.Core
-Imports BrateNoCommon.Entities
-Imports BrateNoCommon.ExportClasses.FeeStructures
+Imports DocuProCommon.Core
+Imports DocuProCommon.Entities
+Imports DocuProCommon.ExportClasses.FeeStructures
 Imports Processors
 
 ''' <summary>

@@ -1,5 +1,5 @@
-Imports BrateNoCommon.Core
-Imports DocumentWorkflowState = BrateNoCommon.POCO.DocumentWorkflowState
+Imports DocuProCommon.Core
+Imports DocumentWorkflowState = DocuProCommon.POCO.DocumentWorkflowState
 
 Public Class WorkflowService
 
