@@ -46,7 +46,7 @@ Public Class TitlesProcessor
 
     Private Function _MapLien(row As Dictionary(Of String, Object)) As Lien
         Return New Lien With {.LienId = row("lien_id"), .TitleId = row("title_id"), .DocumentId = row("document_id"), .HolderName = row("holder_name"),
-                              .IsReleased = row("is_released"), .TerminationDocumentId = row("termination_document_id")}
+                              .IsReleased = row("is_released"), .TerminationDocumentId = If(row("termination_document_id") Is Nothing, New Integer?, CInt(row("termination_document_id")))}
     End Function
 
 #End Region
