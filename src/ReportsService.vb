@@ -89,7 +89,7 @@ Public Class ReportsService
         reportData.Documents = _reportsProcessor.Value.GetFeeAndReceptionReportDocuments(criteria)
         ' Every optional section below is fetched with these ids, so each section covers exactly
         ' the documents returned above. An empty document list is passed on as an empty id list.
-        documentIds = reportData.Documents.Select(Function(document) (document.DocumentId)).ToList()
+        documentIds = reportData.Documents.Select(Function(document) document.DocumentId).ToList()
         If criteria.ShowAccountBreakdown Then
 
             reportData.RevenueAccountsBreakdown = _accountProcessor.Value.GetRevenueAccountBreakdownsByDocumentId(documentIds)
@@ -289,7 +289,7 @@ Public Class ReportsService
     Private Sub _InitializeProcessors()
         _accountProcessor = New Lazy(Of AccountProcessor)(Function() _LoadAccountProcessor())
         _utilitiesProcessor = New Lazy(Of UtilitiesProcesor)(Function() _LoadUtilitiesProcesor())
-        _reportsProcessor = New Lazy(Of ReportsProcessor)(Function() _LoadReportsProcesor())
+        _reportsProcessor = New Lazy(Of ReportsProcessor)(Function() _LoadReportsProcessor())
         _securityProcessor = New Lazy(Of SecurityProcessor)(Function() _LoadSecurityProcessor())
         _legalsProcessor = New Lazy(Of LegalsProcessor)(Function() _LoadLegalsProcessor())
         _relatedDocumentProcessor = New Lazy(Of RelatedDocumentProcessor)(Function() _LoadRelatedDocumentProcessor())
@@ -328,7 +328,7 @@ Public Class ReportsService
         End If
 
     End Function
-    Private Function _LoadReportsProcesor() As ReportsProcessor
+    Private Function _LoadReportsProcessor() As ReportsProcessor
 
         If String.IsNullOrWhiteSpace(_connectionString) Then
             Return New ReportsProcessor()

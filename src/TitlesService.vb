@@ -40,11 +40,11 @@ Public Class TitlesService
 
     Private Sub _InitializeProcessors()
 
-        _titlesProcessor = New Lazy(Of TitlesProcessor)(Function() _LoadDocumentProcessor())
+        _titlesProcessor = New Lazy(Of TitlesProcessor)(Function() _LoadTitlesProcessor())
 
     End Sub
 
-    Private Function _LoadDocumentProcessor() As TitlesProcessor
+    Private Function _LoadTitlesProcessor() As TitlesProcessor
         If String.IsNullOrWhiteSpace(_connectionString) Then
             Return New TitlesProcessor()
         Else

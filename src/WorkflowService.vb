@@ -46,9 +46,7 @@ Public Class WorkflowService
     Public Function GetDocumentCurrentState(documentId As Integer) As DocumentWorkflowState
         ' Runs before Value, so the id is checked before the processor is built.
         Argument.IsNumericStringNotNullAndGreaterThanZero(CStr(documentId), "documentId")
-        Dim workflowState = _workflowProcessor.Value.GetDocumentCurrentState(documentId)
-
-        Return workflowState
+        Return _workflowProcessor.Value.GetDocumentCurrentState(documentId)
     End Function
 
 
